@@ -184,6 +184,12 @@ Public Class Settings
     End Get
   End Property
 
+  Public Shared ReadOnly Property AppSystemPath() As String
+    Get
+      Return Settings.AppDirectory + _DirAppSystem
+    End Get
+  End Property
+
 
   Public Shared ReadOnly Property SystemTempPath() As String
     Get

@@ -59,7 +59,7 @@ Partial Public Class frmMainWindow
         '
         'SystrayMenu
         '
-        Me.SystrayMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnAbout, Me.mnUpdateNow, Me.mnSep, Me.mnExit})
+        Me.SystrayMenu.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnAbout, Me.mnUpdateNow, Me.mnSettings, Me.mnSep, Me.mnExit})
         '
         'mnAbout
         '
@@ -74,18 +74,18 @@ Partial Public Class frmMainWindow
         '
         'mnSep
         '
-        Me.mnSep.Index = 2
+        Me.mnSep.Index = 3
         Me.mnSep.Text = "-"
         '
         'mnExit
         '
-        Me.mnExit.Index = 3
+        Me.mnExit.Index = 4
         Me.mnExit.Text = "E&xit"
         '
         'mnSettings
         '
-        Me.mnSettings.Index = -1
-        Me.mnSettings.Text = ""
+        Me.mnSettings.Index = 2
+        Me.mnSettings.Text = "&Settings..."
         '
         'UpdateTimer
         '

@@ -790,7 +790,7 @@ Public Class frmMainWindow
     Public Sub Increment(ByVal value As Integer) Implements IProgressCallBack.Increment
         Me.Invoke(New OneIntInvoker(AddressOf DoIncrement), New Object() {value})
     End Sub
-    Public Sub TheEnd() Implements IProgressCallBack.End
+    Public Sub TheEnd() Implements IProgressCallBack.TheEnd
         Me.Invoke(New MethodInvoker(AddressOf DoTheEnd))
     End Sub
     Public Sub LogTextSilent(ByVal value As String) Implements IProgressCallBack.LogTextSilent
