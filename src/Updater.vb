@@ -117,7 +117,7 @@ Public Class Updater
     Public Function ServerUpdate(ByVal Version As Integer, ByVal Callback As IProgressCallBack) As Boolean
         Dim ExitCode As Integer
         Try
-            ExitCode = ShellOp.ShellExec(Settings.LocalServerUpdates & Version & "\" & Settings.DataUpdateExe, String.Format("""{0}""", Settings.DataDirectory))
+            ExitCode = ShellOp.ShellExec(Settings.LocalServerUpdates & Version & "\" & Settings.DataUpdateExe, String.Format("""{0}""", Settings.DataDirectory.TrimEnd("\"c)))
         Catch ex As Exception
             _LastError = ex.Message
             Return False

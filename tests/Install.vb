@@ -40,6 +40,7 @@ Friend Module Install
     ' The site's packages unpacked on the server up to Latest, as another computer's download
     ' leaves them.
     Public Sub ServerHasPackages(ByVal Latest As Integer)
+        Directory.CreateDirectory(Share & "Updates")
         File.Copy(Root & "/site/updates.ini", Share & "Updates/updates.ini", True)
         Dim Ini As New fundupdate.UpdateIni(Share & "Updates/Serverupdates.ini")
         For Version As Integer = 1 To Latest
