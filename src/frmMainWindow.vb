@@ -224,6 +224,14 @@ Public Class frmMainWindow
 
     End Sub
 
+    ' Mono goes on showing a form that its Load closed: a closed form stays closed.
+    Protected Overrides Sub SetVisibleCore(ByVal value As Boolean)
+        Try
+            MyBase.SetVisibleCore(value)
+        Catch ex As ObjectDisposedException When IsDisposed
+        End Try
+    End Sub
+
     Private Sub UpdateTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles UpdateTimer.Tick
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         'Tells my client object that it's time to check the server for updates

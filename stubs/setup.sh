@@ -3,7 +3,9 @@
 #   ROOT/site     the update site and licence server (stubs/site, and each version's package
 #                 ROOT/site/N/update.exe: a zip of stubs/packages/N plus the built dataupdater.exe)
 #   ROOT/client   the Fundraiser client folder, ROOT/share/data the database on the server share,
-#   ROOT/home     a HOME whose Mono registry holds what Fundraiser's own setup would write.
+#   ROOT/home     a HOME whose Mono registry holds what Fundraiser's own setup would write,
+#   ROOT/fundupdate  Mono's runtime under the program's name: Mono names another process after its
+#                 binary, and the program looks for a second copy of itself by that name.
 # The site is laid anew each time; the install only when it is missing, so it keeps its state.
 # Usage: stubs/setup.sh ROOT PORT
 set -e
@@ -18,6 +20,7 @@ for dir in "$stubs"/packages/*; do
   mkdir -p "$root/site/$n" && (cd "$root/package" && python3 -m zipfile -c "$root/site/$n/update.exe" *)
 done
 rm -rf "$root/package"
+cp "$(readlink -f "$(command -v mono)")" "$root/fundupdate"
 [ -d "$root/home" ] && exit 0
 mkdir -p "$root/client" "$root/share/data"
 echo "Stand-in Fundraiser database." > "$root/share/data/fundraiser.db"

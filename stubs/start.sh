@@ -14,4 +14,4 @@ site=$!
 trap 'kill $site' EXIT
 export HOME="$root/home" PATH="$top/stubs/path:$PATH" MONO_IOMAP=all
 run=; [ -n "$DISPLAY" ] || run="xvfb-run -a"
-$run mono "$top/src/bin/Debug/net48/fundupdate.exe"
+$run "$root/fundupdate" "$top/src/bin/Debug/net48/fundupdate.exe"

@@ -34,6 +34,7 @@ Friend Module Install
     Public Sub SetValue(ByVal Name As String, ByVal Value As String)
         Dim Key As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\Prinofen\Fundraiser 7.0\Application Paths")
         If Value Is Nothing Then Key.DeleteValue(Name, False) Else Key.SetValue(Name, Value)
+        Key.Flush()
         Key.Close()
     End Sub
 
@@ -134,3 +135,16 @@ Friend Class Dialogs
     End Sub
 
 End Class
+
+Friend Module Tray
+
+    ' Raises a stand-in control's event as a click on the tray would.
+    Public Sub Raise(ByVal Source As Object, ByVal EventName As String, ByVal ParamArray Args() As Object)
+        CType(Source.GetType().GetField(EventName & "Event", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Source), [Delegate]).DynamicInvoke(Args)
+    End Sub
+
+    Public Function PageText(ByVal Window As fundupdate.frmMainWindow) As String
+        Return Window.webUpdateDescription.Controls(0).Text
+    End Function
+
+End Module
