@@ -1,6 +1,6 @@
 ' Stand-in for the outside browser control AxSHDocVw.AxWebBrowser and SHDocVw's command enums:
 ' Navigate shows the page's text, tags left out, in a read-only box; ExecWB's print command shows
-' the PrintDialog and prints that text.
+' the PrintDialog and prints that text, or shows why it cannot (no printer).
 Imports System.Drawing.Printing
 Imports System.Text.RegularExpressions
 
@@ -62,7 +62,11 @@ Namespace AxSHDocVw
             Dialog.Document = Document
             If cmdexecopt = SHDocVw.OLECMDEXECOPT.OLECMDEXECOPT_PROMPTUSER AndAlso Dialog.ShowDialog(Me) <> DialogResult.OK Then Return
             PrintedChars = 0
-            Document.Print()
+            Try
+                Document.Print()
+            Catch ex As InvalidPrinterException
+                MessageBox.Show(Me, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End Try
         End Sub
 
         Private Sub Document_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs) Handles Document.PrintPage
