@@ -56,9 +56,9 @@ Friend Module Install
         Return File.ReadAllText(Client & "FundUpdatelog.txt")
     End Function
 
-    ' Pumps the window's messages until Condition holds or a minute has gone.
-    Public Function WaitFor(ByVal Condition As Func(Of Boolean)) As Boolean
-        Dim Deadline As Date = Now.AddMinutes(1)
+    ' Pumps the window's messages until Condition holds or Seconds have gone.
+    Public Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Integer = 60) As Boolean
+        Dim Deadline As Date = Now.AddSeconds(Seconds)
         While Not Condition() AndAlso Now < Deadline
             Application.DoEvents()
             Threading.Thread.Sleep(20)

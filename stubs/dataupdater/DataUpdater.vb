@@ -7,7 +7,9 @@ Module DataUpdater
 
     Function Main(ByVal args() As String) As Integer
         If args.Length = 0 OrElse Not Directory.Exists(args(0)) Then Return 1
-        File.AppendAllText(Path.Combine(args(0), "dataupdates.log"), AppDomain.CurrentDomain.BaseDirectory & Environment.NewLine)
+        ' The package folder as the updater named it, which may hold Windows separators.
+        Dim Program As String = Reflection.Assembly.GetEntryAssembly().Location
+        File.AppendAllText(Path.Combine(args(0), "dataupdates.log"), Program.Substring(0, Program.LastIndexOfAny({"/"c, "\"c})) & Environment.NewLine)
         Return 0
     End Function
 
