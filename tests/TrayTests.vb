@@ -45,6 +45,7 @@ Public Class TrayTests
                     CType(Box, fundupdate.frmSettings).btnCancel.PerformClick()
                 End Sub)
             Window.Show()
+            Assert.Contains(Window.mnSettings, Window.SystrayIcon.ContextMenu.MenuItems.Cast(Of MenuItem))
             Window.mnSettings.PerformClick()
             Window.mnSettings.PerformClick()
             Assert.True(Ini.ProxyEnabled)

@@ -28,6 +28,20 @@ Namespace mdobler.XPCommonControls
             End Set
         End Property
 
+        ' Mono scales the panel and its controls by the font, then its anchors stretch it again as
+        ' the form grows: the panel keeps the designer's layout and lets its anchors fit it.
+        Protected Overrides Sub ScaleCore(ByVal dx As Single, ByVal dy As Single)
+        End Sub
+
+        Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
+        End Sub
+
+        Protected Overrides ReadOnly Property ScaleChildren() As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             MyBase.OnPaint(e)
             e.Graphics.FillRectangle(Brushes.MidnightBlue, 0, 0, Width, Padding.Top)
