@@ -3,7 +3,9 @@
 #   ROOT/site     the update site and licence server (stubs/site, and each version's package
 #                 ROOT/site/N/update.exe: a zip of stubs/packages/N plus the built dataupdater.exe)
 #   ROOT/client   the Fundraiser client folder, ROOT/share/data the database on the server share,
-#   ROOT/home     a HOME whose Mono registry holds what Fundraiser's own setup would write,
+#   ROOT/home     a HOME whose Mono registry holds what Fundraiser's own setup would write, and
+#                 whose fontconfig gives the forms' Microsoft Sans Serif as the metric-compatible
+#                 Liberation Sans (fonts-liberation), so they keep their designer sizes,
 #   ROOT/fundupdate  Mono's runtime under the program's name: Mono names another process after its
 #                 binary, and the program looks for a second copy of itself by that name.
 # The site is laid anew each time; the install only when it is missing, so it keeps its state.
@@ -34,4 +36,12 @@ cat > "$keys/values.xml" <<XML
 <value name="AutoUpdateURL" type="string">http://127.0.0.1:$port/</value>
 <value name="ECommUrl" type="string">http://127.0.0.1:$port/</value>
 </values>
+XML
+mkdir -p "$root/home/.config/fontconfig"
+cat > "$root/home/.config/fontconfig/fonts.conf" <<XML
+<?xml version="1.0"?>
+<!DOCTYPE fontconfig SYSTEM "fonts.dtd">
+<fontconfig>
+<alias binding="same"><family>Microsoft Sans Serif</family><prefer><family>Liberation Sans</family></prefer></alias>
+</fontconfig>
 XML

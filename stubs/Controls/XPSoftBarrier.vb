@@ -28,17 +28,10 @@ Namespace mdobler.XPCommonControls
             End Set
         End Property
 
-        ' Mono scales the panel and its controls by the font, then its anchors stretch it again as
-        ' the form grows: the panel keeps the designer's layout and lets its anchors fit it.
-        Protected Overrides Sub ScaleCore(ByVal dx As Single, ByVal dy As Single)
-        End Sub
-
-        Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
-        End Sub
-
-        Protected Overrides ReadOnly Property ScaleChildren() As Boolean
+        ' The controls sit below the header band as the designer placed them, not below the padding.
+        Public Overrides ReadOnly Property DisplayRectangle() As Rectangle
             Get
-                Return False
+                Return ClientRectangle
             End Get
         End Property
 
