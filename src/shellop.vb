@@ -13,6 +13,7 @@ Public Class ShellOp
 
     Public Shared Function DirectoryCopy(ByVal SourceDir As String, ByVal DestDir As String, ByVal SpanSubdir As Boolean, ByVal Callback As IProgressCallBack) As Boolean
         Dim accumulate As Boolean = False
+        Dim copied As Boolean = True
 
         Try
             Dim CopyTable As DataSet
@@ -44,7 +45,9 @@ Public Class ShellOp
                     Exit For
                 End If
                 If CopyTable.Tables("Copy").Rows(i).Item("Type") = "FILE" Then
-                    CopyFile(CopyTable.Tables("Copy").Rows(i).Item("Source"), CopyTable.Tables("Copy").Rows(i).Item("Destination"), True)
+                    If Not CopyFile(CopyTable.Tables("Copy").Rows(i).Item("Source"), CopyTable.Tables("Copy").Rows(i).Item("Destination"), True) Then
+                        copied = False
+                    End If
                     If Not (Callback Is Nothing) Then
                         Callback.Increment(1)
                     End If
@@ -54,7 +57,7 @@ Public Class ShellOp
             If Not (Callback Is Nothing) Then
                 Callback.TheEnd()
             End If
-            accumulate = True
+            accumulate = copied
 
         Catch
         End Try
@@ -79,7 +82,7 @@ Public Class ShellOp
         Return CopyTable
     End Function
 
-    Private Shared Function AddToTable(ByVal CopyTable As DataSet, ByVal Type As String, ByVal Source As String, ByVal Destination As String, ByVal Size As Integer) As Boolean
+    Private Shared Function AddToTable(ByVal CopyTable As DataSet, ByVal Type As String, ByVal Source As String, ByVal Destination As String, ByVal Size As Long) As Boolean
         Dim Row As DataRow
 
         Row = CopyTable.Tables("Copy").NewRow()
@@ -173,7 +176,7 @@ Public Class ShellOp
       ' First unregister any previous library
       Call ShellExec("regsvr32.exe", String.Format("/u /s ""{0}""", DestLib))
       ' now copy the new version
-      Call CopyFile(FInfo.FullName, DestDir & "\" & FInfo.Name, True)
+      If Not CopyFile(FInfo.FullName, DestDir & "\" & FInfo.Name, True) Then Return False
     Else
       DestLib = LibraryName
       Call ShellExec("regsvr32.exe", String.Format("/u /s ""{0}""", DestLib))
@@ -208,8 +211,10 @@ Public Class ShellOp
     If (asp.HasExited) Then
       ret = asp.ExitCode
     Else
-      ret = 0
+      asp.Kill()
+      ret = -1
     End If
+    asp.Dispose()
 
     ShellExec = ret
   End Function

@@ -68,16 +68,18 @@ Friend Module Install
 
 End Module
 
-''' <summary>The progress of an Updater step, with an abort that the test sets.</summary>
+''' <summary>The progress of an Updater step, its total, with an abort that the test sets.</summary>
 Friend Class Progress
     Implements fundupdate.IProgressCallBack
 
     Public Aborted As Boolean
+    Public Total As Integer
     Public ReadOnly Lines As New List(Of String)
 
     Public Sub Begin() Implements fundupdate.IProgressCallBack.Begin
     End Sub
     Public Sub Begin(ByVal min As Integer, ByVal max As Integer) Implements fundupdate.IProgressCallBack.Begin
+        Total = max
     End Sub
     Public Sub LogText(ByVal value As String, ByVal bold As Boolean) Implements fundupdate.IProgressCallBack.LogText
         Lines.Add(value)

@@ -84,6 +84,22 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
+    Public Sub ABackupTakesFilesOver2GBAndFailsOnAFileItCannotCopy()
+        Install.Reset()
+        Directory.CreateDirectory(Install.Share & "Updates")
+        Using Database As New FileStream(Install.Database, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Assert.False(New Updater().ServerBackup(1, New Progress))
+        End Using
+        Assert.Equal(0, Updater.GetServerIni.Succeeded)
+        Using Archive As New FileStream(Install.Share & "data/archive.db", FileMode.Create)
+            Archive.SetLength(3L << 30)
+        End Using
+        Dim Counted As New Progress With {.Aborted = True}
+        Call New Updater().ServerBackup(1, Counted)
+        Assert.Equal(2, Counted.Total)
+    End Sub
+
+    <Fact>
     Public Sub AFailingDataUpdaterLeavesTheDatabaseVersion()
         Install.Reset()
         Install.ServerHasPackages(1)
