@@ -28,12 +28,13 @@ Public Class frmMainWindow
             Return _CurrentState
         End Get
         Set(ByVal Value As AppState)
+            ' The setter is called from worker threads too; it sets the controls, the tray icon
+            ' and the timer on the form's thread.
+            If Me.InvokeRequired Then
+                Me.Invoke(New MethodInvoker(Sub() CurrentState = Value))
+                Return
+            End If
             _CurrentState = Value
-            ' The setter is called from worker threads and sets control properties directly.
-            ' Turning the check off stops Windows Forms from raising its cross-thread exception.
-            Form.CheckForIllegalCrossThreadCalls = False
-            Form.CheckForIllegalCrossThreadCalls = False
-            Form.CheckForIllegalCrossThreadCalls = False
 
             ' Checking and NoConnection change only the tray icon and text; the buttons keep their
             ' earlier state.
@@ -261,7 +262,7 @@ Public Class frmMainWindow
     End Sub
 
     Private Sub form1_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        log.AddText("Fundraiser Live Updates shutdown")
+        If log IsNot Nothing Then log.AddText("Fundraiser Live Updates shutdown")
 
         Dim u As New Updater
         If (u.AllowRemoteUpdates()) Then
@@ -545,11 +546,13 @@ Public Class frmMainWindow
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         'This is the secondary thread for updating
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        While (IsWorking() = True)
-            System.Threading.Thread.Sleep(1000)
-        End While
+        SyncLock progress_running
+            While (IsWorking() = True)
+                System.Threading.Thread.Sleep(1000)
+            End While
 
-        InitWork()
+            InitWork()
+        End SyncLock
 
         ' status is this form, passed through QueueUserWorkItem. Its IProgressCallBack methods use
         ' Invoke, so the log list is changed on the UI thread.
@@ -711,23 +714,27 @@ Public Class frmMainWindow
             CurrentState = AppState.Halted
         End If
 
-        UpdateTimer.Start()
+        Me.Invoke(New MethodInvoker(AddressOf UpdateTimer.Start))
         FinishWork()
     End Sub
     Private Sub Thread_RollbackNew(ByVal status As Object)
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         'This is the secondary thread for rolling back updates
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        While (IsWorking() = True)
-            System.Threading.Thread.Sleep(1000)
-        End While
+        SyncLock progress_running
+            While (IsWorking() = True)
+                System.Threading.Thread.Sleep(1000)
+            End While
 
-        InitWork()
+            InitWork()
+        End SyncLock
 
         ' The window is shown so the user can follow the rollback log.
-        Me.Show()
-        Me.BringToFront()
-        Me.WindowState = FormWindowState.Normal
+        Me.Invoke(New MethodInvoker(Sub()
+                                        Me.Show()
+                                        Me.BringToFront()
+                                        Me.WindowState = FormWindowState.Normal
+                                    End Sub))
         Dim u As Updater
 
 
@@ -746,7 +753,7 @@ Public Class frmMainWindow
         End If
         ' No automatic checks run after a rollback. Halted still lets the user start one, and that
         ' restarts the timer.
-        UpdateTimer.Stop()
+        Me.Invoke(New MethodInvoker(AddressOf UpdateTimer.Stop))
         CurrentState = AppState.Halted
         ws.LogText("Rollback complete", False)
 

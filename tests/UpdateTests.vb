@@ -63,6 +63,9 @@ Public Class UpdateTests
             Assert.Contains("Your Fundraiser support license has expired, please contact Prinofen to renew it#-1", Log)
             Assert.EndsWith("Update Failed.#-1" & vbLf & "Please contact Fundraiser support if the problem persists#-1", Log)
             Assert.Equal("Fundraiser Live Updates: Updates Stopped", Window.SystrayIcon.Text)
+            ' The scheduled checks go on after the run.
+            Window.UpdateTimer.Interval = 100
+            Assert.True(Install.WaitFor(Function() Window.SystrayIcon.Text.EndsWith("Updates Available"), 5))
         End Using
         Assert.False(Directory.Exists(Install.Share & "Updates/1"))
     End Sub
