@@ -33,6 +33,7 @@ Public Class CRegistry
             If SubKey Is Nothing Then SubKey = RegKey.CreateSubKey(SubKeyName)
 
             SubKey.SetValue(ValueName, Value)
+            SubKey.Close()
 
             Return True
 
@@ -83,6 +84,7 @@ Public Class CRegistry
             ' empty stored string also counts as not found.
             ErrInfo = ex.Message 'process error here
         Finally
+            If Not SubKey Is Nothing Then SubKey.Close()
             'Verify results
             If ErrInfo = "" And Result = "" Then ErrInfo = "No value found for requested registry key"
         End Try

@@ -45,7 +45,7 @@ Public Class UpdateCon
             CopyData(response.GetResponseStream(), fs, Callback)
             If Callback IsNot Nothing Then _
                 Callback.TheEnd()
-            If fs.Length = response.ContentLength Then
+            If response.ContentLength = -1 OrElse fs.Length = response.ContentLength Then
                 bRes = True
             Else
                 _lasterror = "file lenght doesn't match expected lenght"

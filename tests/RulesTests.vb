@@ -32,9 +32,9 @@ Public Class RulesTests
         Dim Answer As IAsyncResult = Server.BeginGetContext(
             Sub(Result)
                 Dim Context As HttpListenerContext = Server.EndGetContext(Result)
-                Context.Response.SendChunked = True
+                Context.Response.ContentLength64 = 100
                 Context.Response.OutputStream.Write(New Byte(49) {}, 0, 50)
-                Context.Response.Close()
+                Context.Response.Abort()
             End Sub, Nothing)
         Assert.False(Con.DownloadFile(Server.Prefixes.First(), "update.exe", Install.Client, New Progress))
         Assert.Equal(50, New FileInfo(Install.Client & "update.exe").Length)
