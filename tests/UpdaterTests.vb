@@ -76,27 +76,20 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Public Sub AnAbortedBackupIsNotTaken()
-        Install.Reset()
-        Dim U As New Updater
-        Assert.False(U.ServerBackup(1, New Progress With {.Aborted = True}))
-        Assert.Equal(0, Updater.GetServerIni.Succeeded)
-    End Sub
-
-    <Fact>
-    Public Sub ABackupTakesFilesOver2GBAndFailsOnAFileItCannotCopy()
+    Public Sub ABackupIsNotTakenWhenAFileCannotBeCopiedOrItIsAborted()
         Install.Reset()
         Directory.CreateDirectory(Install.Share & "Updates")
         Using Database As New FileStream(Install.Database, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             Assert.False(New Updater().ServerBackup(1, New Progress))
         End Using
-        Assert.Equal(0, Updater.GetServerIni.Succeeded)
         Using Archive As New FileStream(Install.Share & "data/archive.db", FileMode.Create)
             Archive.SetLength(3L << 30)
         End Using
         Dim Counted As New Progress With {.Aborted = True}
-        Call New Updater().ServerBackup(1, Counted)
+        Assert.False(New Updater().ServerBackup(1, Counted))
+        ' Every file is counted, the one over 2 GB too.
         Assert.Equal(2, Counted.Total)
+        Assert.Equal(0, Updater.GetServerIni.Succeeded)
     End Sub
 
     <Fact>
