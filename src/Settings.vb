@@ -144,7 +144,7 @@ Public Class Settings
 
   Public Shared ReadOnly Property LocalServerPath() As String
     Get
-      Return Mid(Settings.DataDirectory, 1, InStr(1, Settings.DataDirectory.ToUpper, _DirAppData.ToString.ToUpper) - 1)
+      Return Mid(Settings.DataDirectory, 1, InStr(1, Settings.DataDirectory.ToUpper, _DirAppData.ToUpper) - 1)
     End Get
   End Property
 

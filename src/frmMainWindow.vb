@@ -66,9 +66,6 @@ Public Class frmMainWindow
                 Case AppState.Updating
                     Me.SystrayIcon.Icon = DownloadIcon
                     Me.SystrayIcon.Text = "Fundraiser Live Updates: Performing Update..."
-                    Dim test As String
-
-                    test = "asdf"
                     Me.btnCancel.Text = "Cancel"
                     Me.btnPrint.Enabled = False
                     Me.btnDownload.Enabled = False
@@ -439,16 +436,14 @@ Public Class frmMainWindow
 
 
         Dim U As Updater
-        Dim RecentUpdates As Boolean
 
 
         U = New Updater
-        RecentUpdates = False
         lstLog.Items.Clear()
         ' lstLog and webUpdateDescription share the same bounds, so only the one in front is
         ' visible. The change log is shown here, and the log list during updates and rollbacks.
         lstLog.SendToBack()
-        webUpdateDescription.Navigate(New Updater().GetChangeLogLocation())
+        webUpdateDescription.Navigate(U.GetChangeLogLocation())
 
         webUpdateDescription.BringToFront()
 
@@ -562,10 +557,8 @@ Public Class frmMainWindow
         Dim counter As Integer
         Dim LocalIni, ServerIni, RemoteIni As UpdateIni
         Dim LatestVersion As Integer
-        Dim UpdateCon As UpdateCon
 
         Dim u As New Updater
-        UpdateCon = New UpdateCon
 
         Dim xupdatesuccessful As Boolean = True
 
@@ -821,7 +814,6 @@ Public Class frmMainWindow
     Private progress_finished As Threading.ManualResetEvent = New Threading.ManualResetEvent(False)
     Private progress_running As Threading.ManualResetEvent = New Threading.ManualResetEvent(False)
     Private progress_text As String
-    Private T As Boolean
 
 
     ' do anything that needs to be done in the GUI thread
