@@ -96,8 +96,8 @@ Public Class frmMainWindow
     End Property
 
     ''' <summary>
-    ''' Init is not a state CheckForUpdates accepts, so no check runs until Form1_Load moves to
-    ''' Running.
+    ''' Init is not a state CheckForUpdates accepts, so no check runs until frmMainWindow_Load moves
+    ''' to Running.
     ''' </summary>
     Private _CurrentState As AppState = AppState.Init
     Private AppPath As String
@@ -120,7 +120,7 @@ Public Class frmMainWindow
     End Sub
 
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMainWindow_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         'Called when the form is loaded
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
@@ -258,7 +258,7 @@ Public Class frmMainWindow
         End If
     End Sub
 
-    Private Sub form1_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMainWindow_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         If log IsNot Nothing Then log.AddText("Fundraiser Live Updates shutdown")
 
         Dim u As New Updater
@@ -293,7 +293,7 @@ Public Class frmMainWindow
 
     End Sub
 
-    Private Sub SystrayIcon_DoubleClick1(ByVal sender As Object, ByVal e As System.EventArgs) Handles SystrayIcon.DoubleClick
+    Private Sub SystrayIcon_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SystrayIcon.DoubleClick
         Select Case CurrentState
             Case AppState.UpdateReady : ShowUpdates()
             Case AppState.NoConnection : CheckForUpdates(True)
@@ -304,7 +304,7 @@ Public Class frmMainWindow
 
     End Sub
 
-    Private Sub mnuSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnSettings.Click
+    Private Sub mnSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnSettings.Click
 
         Dim tmpsettings As frmSettings = New frmSettings
         tmpsettings.ShowDialog(Me)
@@ -560,7 +560,7 @@ Public Class frmMainWindow
 
         Dim u As New Updater
 
-        Dim xupdatesuccessful As Boolean = True
+        Dim updatesuccessful As Boolean = True
 
         LocalIni = u.GetLocalIni()
         ServerIni = u.GetServerIni()
@@ -586,9 +586,9 @@ Public Class frmMainWindow
         ' 8. If LatestVersion is not above the client version, the body never runs and the run
         ' ends as up to date.
         For counter = LocalIni.InstalledVersion + 1 To LatestVersion
-            ' Once a step fails, xupdatesuccessful stays False. Every later step in this and the
+            ' Once a step fails, updatesuccessful stays False. Every later step in this and the
             ' following passes is then skipped, and no further headings are written.
-            If (xupdatesuccessful) Then
+            If (updatesuccessful) Then
                 ws.LogText(String.Format("Update {0}", RemoteIni.GetVersionName(counter)), True)
             End If
 
@@ -598,41 +598,41 @@ Public Class frmMainWindow
 
                 ' download needs to be done, cope with aborted stuff
                 ' let's check their SAK is for today if we need to
-                If (xupdatesuccessful And Not (ws.IsAborted) AndAlso ServerIni.LatestVersion < counter) Then
+                If (updatesuccessful And Not (ws.IsAborted) AndAlso ServerIni.LatestVersion < counter) Then
                     ' The license is checked before each download. A failed check is shown as a
-                    ' non-critical entry, but it still sets xupdatesuccessful to False.
+                    ' non-critical entry, but it still sets updatesuccessful to False.
                     If (u.CheckSak) Then
                         ws.LogText("Downloading", False)
 
-                        xupdatesuccessful = u.RemoteUpdate(counter, Me)
-                        ws.SetResult(xupdatesuccessful, u.LastError, False)
+                        updatesuccessful = u.RemoteUpdate(counter, Me)
+                        ws.SetResult(updatesuccessful, u.LastError, False)
                     Else
                         ws.LogText("Your Fundraiser support license has expired, please contact Prinofen to renew it", False)
                         ws.LogText("           www.vendor-support.example", False)
                         ws.SetResult(False, "license expired", True)
 
-                        xupdatesuccessful = False
+                        updatesuccessful = False
                     End If
                 End If
 
                 ' Run the database update around here
                 ' this routine handles updates and backups - when we have a sak but expired license
                 ' so it may fail.
-                If (xupdatesuccessful And Not (ws.IsAborted) AndAlso ServerIni.InstalledVersion < counter) Then
+                If (updatesuccessful And Not (ws.IsAborted) AndAlso ServerIni.InstalledVersion < counter) Then
                     Try
                         ws.LogText("Backing up database (This may take some time depending on the size of your database.)", False)
-                        xupdatesuccessful = u.ServerBackup(counter, ws)
-                        ws.SetResult(xupdatesuccessful, u.LastError, False)
+                        updatesuccessful = u.ServerBackup(counter, ws)
+                        ws.SetResult(updatesuccessful, u.LastError, False)
 
-                        If (xupdatesuccessful And Not (ws.IsAborted)) Then
+                        If (updatesuccessful And Not (ws.IsAborted)) Then
                             ws.LogText("Updating Database", False)
-                            xupdatesuccessful = u.ServerUpdate(counter, Me)
-                            ws.SetResult(xupdatesuccessful, u.LastError, False)
+                            updatesuccessful = u.ServerUpdate(counter, Me)
+                            ws.SetResult(updatesuccessful, u.LastError, False)
 
                             ' Rollback is only attempted when the server ini held Succeeded = 99
-                            ' at the start of the run, the same condition Form1_Load uses to offer
-                            ' a restore.
-                            If (xupdatesuccessful = False AndAlso ServerIni.Succeeded = 99) Then
+                            ' at the start of the run, the same condition frmMainWindow_Load uses
+                            ' to offer a restore.
+                            If (updatesuccessful = False AndAlso ServerIni.Succeeded = 99) Then
                                 ws.LogText("Attempting server rollback (This may take some time depending on the size of your database.)", False)
                                 ws.SetResult(u.ServerRollBack(ServerIni.BackupStamp, Me), u.LastError, False)
                             End If
@@ -646,23 +646,23 @@ Public Class frmMainWindow
             End If
 
             ' we can update the db already - so see if we can update the client
-            If (xupdatesuccessful And Not (ws.IsAborted) AndAlso LocalIni.InstalledVersion < counter AndAlso counter <= ServerIni.InstalledVersion) Then
+            If (updatesuccessful And Not (ws.IsAborted) AndAlso LocalIni.InstalledVersion < counter AndAlso counter <= ServerIni.InstalledVersion) Then
                 Try
                     ws.LogText("Backing Up Client application", False)
-                    xupdatesuccessful = u.LocalBackup(counter, ws)
-                    ws.SetResult(xupdatesuccessful, u.LastError, False)
+                    updatesuccessful = u.LocalBackup(counter, ws)
+                    ws.SetResult(updatesuccessful, u.LastError, False)
 
-                    If (xupdatesuccessful And Not (ws.IsAborted)) Then
+                    If (updatesuccessful And Not (ws.IsAborted)) Then
                         ws.LogText("Updating Up Client application", False)
-                        xupdatesuccessful = u.LocalUpdate(counter, Me)
-                        ws.SetResult(xupdatesuccessful, u.LastError, False)
+                        updatesuccessful = u.LocalUpdate(counter, Me)
+                        ws.SetResult(updatesuccessful, u.LastError, False)
 
 
-                        If (xupdatesuccessful And Not (ws.IsAborted)) Then
-                            xupdatesuccessful = u.InstallLibrarys(Me)
+                        If (updatesuccessful And Not (ws.IsAborted)) Then
+                            updatesuccessful = u.InstallLibrarys(Me)
                             ' A library install failure is shown as non-critical, but its result
-                            ' still becomes xupdatesuccessful and ends the run.
-                            ws.SetResult(xupdatesuccessful, u.LastError, True)
+                            ' still becomes updatesuccessful and ends the run.
+                            ws.SetResult(updatesuccessful, u.LastError, True)
 
                         Else
                             ' Reached when the client update failed or the user cancelled after
@@ -686,7 +686,7 @@ Public Class frmMainWindow
             ' The loop does not stop on IsAborted, so an abort is reported once for each remaining
             ' version.
             If Not (ws.IsAborted) Then
-                If xupdatesuccessful Then
+                If updatesuccessful Then
                     ws.LogText("Update Complete.", True)
                     ws.LogText("", False)
                 End If
@@ -698,7 +698,7 @@ Public Class frmMainWindow
 
         ' Halted, unlike Updating, is a state CheckForUpdates accepts, so the user can try again
         ' from the tray.
-        If xupdatesuccessful And Not (ws.IsAborted) Then
+        If updatesuccessful And Not (ws.IsAborted) Then
             ws.LogText("Fundraiser is up to date.", True)
             CurrentState = AppState.Running
         Else
