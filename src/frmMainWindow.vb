@@ -541,13 +541,7 @@ Public Class frmMainWindow
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         'This is the secondary thread for updating
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        SyncLock progress_running
-            While (IsWorking() = True)
-                System.Threading.Thread.Sleep(1000)
-            End While
-
-            InitWork()
-        End SyncLock
+        InitWork()
 
         ' status is this form, passed through QueueUserWorkItem. Its IProgressCallBack methods use
         ' Invoke, so the log list is changed on the UI thread.
@@ -714,13 +708,7 @@ Public Class frmMainWindow
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         'This is the secondary thread for rolling back updates
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        SyncLock progress_running
-            While (IsWorking() = True)
-                System.Threading.Thread.Sleep(1000)
-            End While
-
-            InitWork()
-        End SyncLock
+        InitWork()
 
         ' The window is shown so the user can follow the rollback log.
         Me.Invoke(New MethodInvoker(Sub()
@@ -881,10 +869,18 @@ Public Class frmMainWindow
         progress_abort.Set()
     End Sub
     Private Sub InitWork()
-        ' Clearing the abort flag keeps a cancel from an earlier run from aborting this one.
-        progress_abort.Reset()
-        progress_finished.Reset()
-        progress_running.Set()
+        ' Waits for a running worker to finish; the lock lets one waiting worker at a time take
+        ' the run.
+        SyncLock progress_running
+            While (IsWorking() = True)
+                System.Threading.Thread.Sleep(1000)
+            End While
+
+            ' Clearing the abort flag keeps a cancel from an earlier run from aborting this one.
+            progress_abort.Reset()
+            progress_finished.Reset()
+            progress_running.Set()
+        End SyncLock
     End Sub
     Private Sub FinishWork()
         progress_finished.Set()
